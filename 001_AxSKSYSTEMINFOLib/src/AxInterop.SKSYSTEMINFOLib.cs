@@ -217,6 +217,25 @@ namespace AxSKSYSTEMINFOLib
             {
             }
         }
+        
+        /// <summary>
+        /// Mono's AxHost makes no ActiveX control off Windows: its CreateHandle throws
+        /// NotSupportedException, and the stand-in in stubs/ then serves as the control, with no
+        /// window of its own. Each later handle request tries again, and the stand-in made first is
+        /// kept, so its blacklist lives as long as the control. Under Windows the real control is
+        /// made as before.
+        /// </summary>
+        protected override void CreateHandle()
+        {
+            try
+            {
+                base.CreateHandle();
+            }
+            catch (System.NotSupportedException)
+            {
+                ocx = ocx ?? new SKSystemInfo.SKSystemInfoControl();
+            }
+        }
     }
 
     /// <summary>

@@ -265,4 +265,53 @@ namespace SKSYSTEMINFOLib {
         [DispId(-552)]
         void AboutBox();
     }
+
+    /// <summary>
+    /// The control's outgoing dispatch interface. It declares no events, so a sink implements
+    /// nothing.
+    /// </summary>
+    [ComImport]
+    [Guid("6B459CE7-9F97-11D5-B7BA-00C0F02DFC67")]
+    [TypeLibType((short)0x1000)]
+    [InterfaceType((short)2)]
+    public interface _DSKSystemInfoEvents {
+    }
+
+    /// <summary>
+    /// The managed face of the outgoing interface; its events, none here, would be wired
+    /// through the event provider.
+    /// </summary>
+    [ComEventInterface(typeof(_DSKSystemInfoEvents), typeof(_DSKSystemInfoEvents_EventProvider))]
+    [TypeLibType((short)0x0010)]
+    [ComVisible(false)]
+    public interface _DSKSystemInfoEvents_Event {
+    }
+
+    /// <summary>
+    /// The coclass interface: it shares the dispatch interface's IID, and new on it creates
+    /// SKSystemInfoClass.
+    /// </summary>
+    [ComImport]
+    [Guid("6B459CE6-9F97-11D5-B7BA-00C0F02DFC67")]
+    [CoClass(typeof(SKSystemInfoClass))]
+    public interface SKSystemInfo : _DSKSystemInfo, _DSKSystemInfoEvents_Event {
+    }
+
+    internal sealed partial class _DSKSystemInfoEvents_EventProvider {
+        /// <summary>
+        /// Ends each sink's connection by its cookie and lets the connection point go. Nothing is
+        /// held before Init has run.
+        /// </summary>
+        public void Finalize() {
+            if (m_ConnectionPoint == null) {
+                return;
+            }
+            foreach (_DSKSystemInfoEvents_SinkHelper sinkHelper in m_aEventSinkHelpers) {
+                m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+            }
+            m_aEventSinkHelpers.Clear();
+            Marshal.ReleaseComObject(m_ConnectionPoint);
+            m_ConnectionPoint = null;
+        }
+    }
 }
