@@ -77,10 +77,6 @@ namespace SKSystemInfo {
             return (value & 4) != 0 ? "static" : (value & 2) != 0 ? "dynamic" : "invalid";
         }
 
-        private static int Index(NetworkInterface networkInterface) {
-            return networkInterface.GetIPProperties().GetIPv4Properties().Index;
-        }
-
         public int GetAddressTranslationTableInfo(ref object pvarAddressTranslationTableInfo) {
             return Fill(ref pvarAddressTranslationTableInfo, ProcTable("arp")
                 .Select(c => new object[] { c[5], c[3], c[0], ArpType(c[2]) }));
@@ -99,18 +95,22 @@ namespace SKSystemInfo {
 
         public int GetInterfacesTableInfo(ref object pvarIfcTableInfo) {
             return Fill(ref pvarIfcTableInfo, NetworkInterface.GetAllNetworkInterfaces().Select(n => {
+                IPv4InterfaceProperties properties = n.GetIPProperties().GetIPv4Properties();
                 IPv4InterfaceStatistics statistics = n.GetIPv4Statistics();
-                return new object[] { Index(n), n.Name, n.NetworkInterfaceType.ToString(),
-                    n.GetIPProperties().GetIPv4Properties().Mtu, n.Speed, n.GetPhysicalAddress().ToString(),
+                return new object[] { properties.Index, n.Name, n.NetworkInterfaceType.ToString(),
+                    properties.Mtu, n.Speed, n.GetPhysicalAddress().ToString(),
                     n.OperationalStatus.ToString(), statistics.BytesReceived, statistics.BytesSent };
             }));
         }
 
         public int GetIpAddressTableInfo(ref object pvarIpAddrTableInfo) {
             return Fill(ref pvarIpAddrTableInfo, NetworkInterface.GetAllNetworkInterfaces()
-                .SelectMany(n => n.GetIPProperties().UnicastAddresses
-                    .Where(a => a.Address.AddressFamily == AddressFamily.InterNetwork)
-                    .Select(a => new object[] { a.Address.ToString(), Index(n), a.IPv4Mask.ToString() })));
+                .SelectMany(n => {
+                    IPInterfaceProperties properties = n.GetIPProperties();
+                    return properties.UnicastAddresses.Where(a => a.Address.AddressFamily == AddressFamily.InterNetwork)
+                        .Select(a => new object[] { a.Address.ToString(), properties.GetIPv4Properties().Index,
+                            a.IPv4Mask.ToString() });
+                }));
         }
 
         public int GetIpInfo(ref object pvarIpInfo) {
