@@ -39,53 +39,53 @@ Partial Public Class Form1
 
         Dim i As Integer
         Dim j As Integer
-        Dim UlBound As Long
-        Dim UhBound As Long
-        Dim LlBound As Long
-        Dim LhBound As Long
-        Dim tempstring As String
-        Dim tempitem As Object
+        Dim FieldLBound As Long
+        Dim RowUBound As Long
+        Dim RowLBound As Long
+        Dim FieldUBound As Long
+        Dim RowText As String
+        Dim TableInfo As Object
 
         ' Each ID must match a Case below, and an item must be selected for this cast.
         Dim MyID As Integer = CType(Combo1.SelectedItem, ComboItem).ID
 
         Select Case MyID
             Case 0
-                AxSKSystemInfo.GetAddressTranslationTableInfo(tempitem)
+                AxSKSystemInfo.GetAddressTranslationTableInfo(TableInfo)
             Case 1
-                AxSKSystemInfo.GetIcmpInfo(tempitem)
+                AxSKSystemInfo.GetIcmpInfo(TableInfo)
             Case 2
-                AxSKSystemInfo.GetInterfacesTableInfo(tempitem)
+                AxSKSystemInfo.GetInterfacesTableInfo(TableInfo)
             Case 3
-                AxSKSystemInfo.GetIpAddressTableInfo(tempitem)
+                AxSKSystemInfo.GetIpAddressTableInfo(TableInfo)
             Case 4
-                AxSKSystemInfo.GetIpInfo(tempitem)
+                AxSKSystemInfo.GetIpInfo(TableInfo)
             Case 5
-                AxSKSystemInfo.GetIpRoutingTableInfo(tempitem)
+                AxSKSystemInfo.GetIpRoutingTableInfo(TableInfo)
             Case 6
-                AxSKSystemInfo.GetTcpConnectTableInfo(tempitem)
+                AxSKSystemInfo.GetTcpConnectTableInfo(TableInfo)
             Case 7
-                AxSKSystemInfo.GetTcpInfo(tempitem)
+                AxSKSystemInfo.GetTcpInfo(TableInfo)
             Case 8
-                AxSKSystemInfo.GetUdpConnectTableInfo(tempitem)
+                AxSKSystemInfo.GetUdpConnectTableInfo(TableInfo)
             Case 9
-                AxSKSystemInfo.GetUdpInfo(tempitem)
+                AxSKSystemInfo.GetUdpInfo(TableInfo)
         End Select
 
         ' The result is a two-dimensional array: dimension 1 holds rows, dimension 2 the fields of
         ' a row. Bounds are read, so any base works.
-        LlBound = LBound(tempitem, 1)
-        UhBound = UBound(tempitem, 1)
-        UlBound = LBound(tempitem, 2)
-        LhBound = UBound(tempitem, 2)
+        RowLBound = LBound(TableInfo, 1)
+        RowUBound = UBound(TableInfo, 1)
+        FieldLBound = LBound(TableInfo, 2)
+        FieldUBound = UBound(TableInfo, 2)
 
-        For i = LlBound To UhBound
-            tempstring = ""
-            For j = UlBound To LhBound
+        For i = RowLBound To RowUBound
+            RowText = ""
+            For j = FieldLBound To FieldUBound
                 ' Five spaces precede every field, e.g. fields "a" and "b" give "     a     b".
-                tempstring = tempstring & "     " & tempitem(i, j)
+                RowText = RowText & "     " & TableInfo(i, j)
             Next
-            ResultsLst.Items.Add(tempstring)
+            ResultsLst.Items.Add(RowText)
         Next
 
     End Sub
