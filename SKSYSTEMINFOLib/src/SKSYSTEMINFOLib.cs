@@ -23,14 +23,11 @@ namespace SKSYSTEMINFOLib {
         private System.Collections.Generic.List<_DSKSystemInfoEvents_SinkHelper> m_aEventSinkHelpers;
         private System.Runtime.InteropServices.ComTypes.IConnectionPoint m_ConnectionPoint;
         private void Init() {
-            System.Runtime.InteropServices.ComTypes.IConnectionPoint tempConnectionPoint = null;
-            // This IID names the outgoing interface whose connection point is requested, and it
-            // must match what the component exposes.
-            Guid CookieGuid = new Guid("6B459CE7-9F97-11D5-B7BA-00C0F02DFC67");
+            // The IID of the outgoing interface, whose connection point is requested.
+            Guid eventsInterfaceGuid = typeof(_DSKSystemInfoEvents).GUID;
             // The ComTypes declaration of FindConnectionPoint returns void, so a container that
             // lacks this connection point throws instead of returning null.
-            m_ConnectionPointContainer.FindConnectionPoint(ref CookieGuid, out tempConnectionPoint);
-            m_ConnectionPoint = tempConnectionPoint;
+            m_ConnectionPointContainer.FindConnectionPoint(ref eventsInterfaceGuid, out m_ConnectionPoint);
             // The sink list starts empty each time Init runs.
             m_aEventSinkHelpers = new System.Collections.Generic.List<_DSKSystemInfoEvents_SinkHelper>();
         }
@@ -170,8 +167,8 @@ namespace SKSYSTEMINFOLib {
     /// </summary>
     [ComImport]
     [Guid("6B459CE6-9F97-11D5-B7BA-00C0F02DFC67")]
-    [TypeLibType((short)0x1010)]
-    [InterfaceType((short)2)]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDispatchable)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface _DSKSystemInfo {
         /// <summary>
         /// The VARIANT is passed by reference in both directions. The component overwrites it with
@@ -272,8 +269,8 @@ namespace SKSYSTEMINFOLib {
     /// </summary>
     [ComImport]
     [Guid("6B459CE7-9F97-11D5-B7BA-00C0F02DFC67")]
-    [TypeLibType((short)0x1000)]
-    [InterfaceType((short)2)]
+    [TypeLibType(TypeLibTypeFlags.FDispatchable)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface _DSKSystemInfoEvents {
     }
 
@@ -282,7 +279,7 @@ namespace SKSYSTEMINFOLib {
     /// through the event provider.
     /// </summary>
     [ComEventInterface(typeof(_DSKSystemInfoEvents), typeof(_DSKSystemInfoEvents_EventProvider))]
-    [TypeLibType((short)0x0010)]
+    [TypeLibType(TypeLibTypeFlags.FHidden)]
     [ComVisible(false)]
     public interface _DSKSystemInfoEvents_Event {
     }
